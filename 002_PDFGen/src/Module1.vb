@@ -1,0 +1,294 @@
+Imports System.IO
+Imports System.Web.Script.Serialization
+Imports PDFGen.AstroCalculations
+Imports PDFGen.AstroReports
+
+Public Module Module1
+
+    ''' <summary>
+    ''' Marks where the JSON ends and the base64 chart images begin in the data file. It is written
+    ''' as two copies of the same character.
+    ''' </summary>
+    Dim delimiter As String = "ѬѬ"
+
+    ''' <summary>
+    ''' args(0) is the report type and args(1) is the path of the data file. If either is missing,
+    ''' the exception is caught below and shown in a message box.
+    ''' </summary>
+    Public Sub Main(args As String())
+
+        Try
+            ' Console.Clear fills the window with the current background colour, so the colour has
+            ' to be set first for the whole window to turn white.
+            Console.BackgroundColor = ConsoleColor.White
+            Console.Clear()
+            Console.ForegroundColor = ConsoleColor.Blue
+            Console.Title = "ASTRO REPORT"
+            Console.Write("      Generating Report Please wait ... ")
+            Dim sJson As String = File.ReadAllText(args(1).ToString)
+            ' An unrecognised report type matches no branch, so no report is built and no error is
+            ' raised.
+            If args(0) = "OnePageReport" Then
+                Call1pageReport(sJson)
+            ElseIf args(0) = "DBAReport" Then
+                callDBAReport(sJson)
+            ElseIf args(0) = "PersonalityReport" Then
+                CallpersonalityReport(sJson)
+            ElseIf args(0) = "PredictionReport" Then
+                CallPredictionReport(sJson)
+            ElseIf args(0) = "CategoryReport" Then
+                CallCategoryReport(sJson)
+            ElseIf args(0) = "ClientReport" Then
+                CallClientReport(sJson)
+            ElseIf args(0) = "FullKPReport" Then
+                CallKPfullpageReport(sJson)
+            ElseIf args(0) = "FullVedicReport" Then
+                CallVedicFullpageReport(sJson)
+            ElseIf args(0) = "MatchMakingReport" Then
+                CallMatchMakingReport(sJson)
+            ElseIf args(0) = "AnnualHoroscope" Then
+                Call1pageReport(sJson)
+            ElseIf args(0) = "MuhurthaReport" Then
+                callMuhurtham(sJson)
+            End If
+            System.IO.File.Delete(args(0).ToString)
+
+        Catch ex As Exception
+            MsgBox(ex)
+        End Try
+
+    End Sub
+
+    Private Sub callMuhurtham(sJsonobj As String)
+        Dim sJson As String = sJsonobj
+
+        ' Each top-level value is itself a JSON string, so every section is deserialized a second
+        ' time. Arrays come back as Object() and objects as dictionaries, and all access to them
+        ' is late-bound.
+        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
+
+        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
+        Dim Oone_muhurthainfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("MuhurthaInfo")))
+
+        ' UserInfo must be an array whose first element has an "Eventname" entry.
+        Dim testobj As New MuhurtamReport(Oone_userinfo, Oone_muhurthainfo, Oone_userinfo(0)("Eventname"))
+        Dim mhrtfilename As String = testobj.GenerateReport()
+        ReportsUtil.ViewFile(mhrtfilename)
+    End Sub
+
+    Private Sub CallClientReport(sJsonobj As String)
+        Dim sJson As String = sJsonobj
+
+        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
+
+        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
+        Dim Oone_ClientInfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("ClientInfo")))
+
+
+        Dim testobj As New ClientReport(Oone_userinfo, Oone_ClientInfo)
+        Dim ClientReportPath As String = testobj.GenerateReport()
+        ReportsUtil.ViewFile(ClientReportPath)
+    End Sub
+
+    Private Sub CallCategoryReport(sJsonobj As String)
+        Dim sJson As String = sJsonobj
+
+        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
+
+        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
+        Dim Oone_CategoryInfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("CategoryInfo")))
+
+
+        Dim testobj As New CategoryReport(Oone_userinfo, Oone_CategoryInfo)
+        Dim CategoryReportPath As String = testobj.GenerateReport()
+        ReportsUtil.ViewFile(CategoryReportPath)
+    End Sub
+
+    Private Sub Call1pageReport(sJsonobj As String)
+        ' The split is on each single delimiter character. The doubled delimiter therefore leaves
+        ' an empty entry at index 1, and the chart image lands at index 2. For example,
+        ' "{json}ѬѬAAAA" splits into {"{json}", "", "AAAA"}.
+        Dim strsplit As String() = sJsonobj.Split(delimiter)
+        Dim chartImage As MemoryStream
+        ' If there is no image after the JSON, this index is out of range and the report fails.
+        chartImage = Base64StringToMemoryStream(strsplit(2))
+        Dim sJson As String = strsplit(0)
+
+        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
+
+        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
+        Dim Oone_houseinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("HouseInfo")))
+        Dim Oone_planetinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("PlanetInfo")))
+        Dim Oone_anataradbainfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("AntaraDBAInfo")))
+        Dim Oone_rpinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("RPInfo")))
+
+
+        Dim testobj As New OnePageReport(Oone_userinfo, Oone_houseinfo, Oone_planetinfo,
+                                             Oone_anataradbainfo, Oone_rpinfo, chartImage)
+        Dim OnepagefilenamePath As String = testobj.GenerateReport()
+        ReportsUtil.ViewFile(OnepagefilenamePath)
+    End Sub
+
+    Private Sub callDBAReport(sJsonobj As String)
+        ' Only the JSON part is used here. Any image text after the delimiter is ignored.
+        Dim strsplit As String() = sJsonobj.Split(delimiter)
+        Dim sJson As String = strsplit(0)
+
+        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
+
+        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
+        Dim Oone_dasa = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Dasa")))
+        Dim Oone_antara = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Antara")))
+        Dim Oone_sukshma = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Sukshma")))
+
+        Dim testobj As New DBAReport(Oone_userinfo, Oone_dasa, Oone_antara, Oone_sukshma)
+        Dim DBAReportFilePath As String = testobj.GenerateReport()
+        ReportsUtil.ViewFile(DBAReportFilePath)
+    End Sub
+
+    Private Sub CallpersonalityReport(sJsonobj As String)
+        Dim strsplit As String() = sJsonobj.Split(delimiter)
+        Dim chartImage As MemoryStream
+        chartImage = Base64StringToMemoryStream(strsplit(2))
+        Dim sJson As String = strsplit(0)
+
+        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
+
+        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
+        Dim Oone_Personality = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Personality")))
+
+        Dim testobj As New PersonalityReport(Oone_userinfo, Oone_Personality, chartImage)
+        Dim PersonalityReportFilePath As String = testobj.GenerateReport()
+        ReportsUtil.ViewFile(PersonalityReportFilePath)
+    End Sub
+
+    Private Sub CallPredictionReport(sJsonobj As String)
+        Dim strsplit As String() = sJsonobj.Split(delimiter)
+        Dim CImage As MemoryStream
+        CImage = Base64StringToMemoryStream(strsplit(2))
+        Dim sJson As String = strsplit(0)
+
+        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
+
+        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
+        Dim Oone_houseinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("HouseInfo")))
+        Dim Oone_planetinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("PlanetInfo")))
+        Dim Oone_anataradbainfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("AntaraDBAInfo")))
+        Dim Oone_rpinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("RPInfo")))
+        Dim Oone_prediction = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Prediction")))
+
+        Dim testobj As New PredictionReport(Oone_userinfo, Oone_houseinfo, Oone_planetinfo,
+                                             Oone_anataradbainfo, Oone_rpinfo, Oone_prediction, CImage)
+        Dim PredictionReportFilePath As String = testobj.GenerateReport()
+        ReportsUtil.ViewFile(PredictionReportFilePath)
+    End Sub
+
+    Private Sub CallKPfullpageReport(sJsonobj As String)
+        Dim strsplit As String() = sJsonobj.Split(delimiter)
+        Dim sJson As String = strsplit(0)
+        ' Images are passed in the order they appear in the file. The JSON at index 0 and the
+        ' empty gaps between delimiter characters are skipped.
+        Dim ChartImages As List(Of MemoryStream) = Base64StringToMemoryStreamList(strsplit)
+        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
+
+        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
+        Dim Oone_houseinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("HouseInfo")))
+        Dim Oone_planetinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("PlanetInfo")))
+        ' The fourth and ninth constructor arguments are both read from the "Antara" key.
+        Dim Oone_antarainfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Antara")))
+        Dim Oone_rpinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("RPInfo")))
+
+        Dim Oone_prediction = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Prediction")))
+        Dim Oone_personality = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Personality")))
+
+        Dim Oone_Dasa = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Dasa")))
+        Dim Oone_Antara = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Antara")))
+        Dim Oone_Sukshma = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Sukshma")))
+
+
+        Dim KpReport As New FullKPReport(Oone_userinfo, Oone_houseinfo, Oone_planetinfo,
+                                         Oone_antarainfo, Oone_rpinfo, Oone_prediction,
+                                         Oone_personality, Oone_Dasa,
+                                         Oone_Antara, Oone_Sukshma, ChartImages)
+        Dim KpReportPath As String = KpReport.GenerateReport()
+        ReportsUtil.ViewFile(KpReportPath)
+    End Sub
+
+    Private Sub CallVedicFullpageReport(sJsonobj As String)
+        Dim strsplit As String() = sJsonobj.Split(delimiter)
+        Dim sJson As String = strsplit(0)
+        Dim ChartImages As List(Of MemoryStream) = Base64StringToMemoryStreamList(strsplit)
+        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
+
+        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
+        Dim Oone_houseinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("HouseInfo")))
+        Dim Oone_planetinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("PlanetInfo")))
+        ' The fourth and eleventh constructor arguments are both read from the "Antara" key.
+        Dim Oone_antarainfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Antara")))
+        Dim Oone_rpinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("RPInfo")))
+
+        Dim Oone_prediction = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Prediction")))
+        Dim Oone_personality = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Personality")))
+
+        Dim Oone_Dasa = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Dasa")))
+        Dim Oone_Antara = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Antara")))
+        Dim Oone_Sukshma = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Sukshma")))
+        Dim Oone_Saptaka = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Saptaka")))
+        Dim Oone_Astaka = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Astaka")))
+
+        Dim VedicReport As New FullVedicReport(Oone_userinfo, Oone_houseinfo, Oone_planetinfo,
+                                               Oone_antarainfo, Oone_rpinfo, Oone_prediction,
+                                               Oone_personality, Oone_Dasa,
+                                               Oone_Antara, Oone_Sukshma, Oone_Saptaka, Oone_Astaka,
+                                               ChartImages)
+        Dim VedicReportPath As String = VedicReport.GenerateReport()
+        ReportsUtil.ViewFile(VedicReportPath)
+    End Sub
+
+    Sub CallMatchMakingReport(sJsonobj As String)
+        Dim strsplit As String() = sJsonobj.Split(delimiter)
+        Dim sJson As String = strsplit(0)
+        Dim ChartImages As List(Of MemoryStream) = Base64StringToMemoryStreamList(strsplit)
+        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
+
+        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
+        Dim Oone_prospectinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("ProspectInfo")))
+
+        ' "MatchNotes" on the first UserInfo element is an array whose items are joined with
+        ' single spaces into one text.
+        Dim MatchmakingReportPath As New MatchMakingReport(Oone_userinfo, Oone_prospectinfo, String.Join(" ", Oone_userinfo(0)("MatchNotes")), ChartImages)
+        Dim MatchReportPath As String = MatchmakingReportPath.GenerateReport()
+        ReportsUtil.ViewFile(MatchReportPath)
+    End Sub
+
+    ''' <summary>
+    ''' Throws FormatException if the text is not valid base64. An empty string gives an empty
+    ''' stream. The stream starts at position 0 and cannot grow beyond the decoded bytes.
+    ''' </summary>
+    Public Function Base64StringToMemoryStream(base64String As String) As MemoryStream
+        Dim bytes As Byte() = Convert.FromBase64String(base64String)
+        Dim stream As MemoryStream = New MemoryStream(bytes)
+        Return stream
+    End Function
+
+    ''' <summary>
+    ''' Index 0 always holds the JSON and is never decoded. Empty entries come from splitting on a
+    ''' two-character delimiter one character at a time, and they are dropped. If the file has no
+    ''' images, the list is empty.
+    ''' </summary>
+    Public Function Base64StringToMemoryStreamList(base64String As String()) As List(Of MemoryStream)
+        Dim memoryStreamList As New List(Of MemoryStream)
+        Dim i As Integer = 0
+        For Each symbolicImage As String In base64String
+            ' Or evaluates both sides, which is harmless here because neither side has a side
+            ' effect.
+            If i = 0 Or symbolicImage = "" Then
+                i = i + 1
+            Else
+                memoryStreamList.Add(Base64StringToMemoryStream(symbolicImage))
+            End If
+
+        Next
+        Return memoryStreamList
+    End Function
+End Module
