@@ -324,7 +324,7 @@ Public Class MatchMakingReport
     ''' Builds a two-column label / ": value" table from row 0 of _sourcedt. Each row reads one
     ''' named column, and a missing column fails at the Item call.
     ''' </summary>
-    Private Function getpdftable_matchinfo(ByVal pgwidth As Decimal, ByVal _sourcedt) As Table
+    Private Function getpdftable_matchinfo(ByVal pgwidth As Decimal, ByVal _sourcedt As Object) As Table
         Dim table As New Table
 
         'add columns
