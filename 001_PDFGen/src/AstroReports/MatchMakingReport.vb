@@ -455,7 +455,7 @@ Public Class MatchMakingReport
         hdrcell.Padding = New Thickness(0, v, 0, v)
         hdrrow.Cells.Add(hdrcell)
 
-        hdrpara = New Paragraph(New Run(": " & _sourcedt(0).Item("longNews")))
+        hdrpara = New Paragraph(New Run(": " & _sourcedt(0).Item("latNews")))
         hdrcell = New TableCell(hdrpara)
         hdrcell.Padding = New Thickness(0, v, 0, v)
         hdrrow.Cells.Add(hdrcell)
@@ -467,7 +467,7 @@ Public Class MatchMakingReport
         hdrcell.Padding = New Thickness(0, v, 0, v)
         hdrrow.Cells.Add(hdrcell)
 
-        hdrpara = New Paragraph(New Run(": " & _sourcedt(0).Item("latNews")))
+        hdrpara = New Paragraph(New Run(": " & _sourcedt(0).Item("longNews")))
         hdrcell = New TableCell(hdrpara)
         hdrcell.Padding = New Thickness(0, v, 0, v)
         hdrrow.Cells.Add(hdrcell)
