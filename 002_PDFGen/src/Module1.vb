@@ -54,7 +54,7 @@ Public Module Module1
             System.IO.File.Delete(args(0).ToString)
 
         Catch ex As Exception
-            MsgBox(ex)
+            MsgBox(ex.ToString())
         End Try
 
     End Sub
