@@ -2,7 +2,8 @@ Imports System.IO
 Imports Xunit
 
 ''' <summary>
-''' What part 001 runs under Mono before a report class: the data file's image segments.
+''' What each part runs under Mono before a report class: the data file's image segments. Part
+''' 002's test project compiles this file too, against its own Module1.
 ''' </summary>
 Public Class Module1Tests
     Private ReadOnly firstImage As Byte() = {137, 80, 78, 71}
