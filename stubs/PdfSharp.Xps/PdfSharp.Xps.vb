@@ -53,8 +53,8 @@ Public Class XpsConverter
             For Each pageUri In ChildSources(package, documentUri, "PageContent")
                 Dim fixedPage = ReadPart(package, pageUri)
                 Dim page = pdf.AddPage()
-                page.Width = XUnit.FromPresentation(CDbl(fixedPage.Attribute("Width")))
-                page.Height = XUnit.FromPresentation(CDbl(fixedPage.Attribute("Height")))
+                page.Width = XUnit.FromPresentation(Num(fixedPage, "Width"))
+                page.Height = XUnit.FromPresentation(Num(fixedPage, "Height"))
                 Using gfx = XGraphics.FromPdfPage(page, XGraphicsUnit.Presentation)
                     DrawChildren(gfx, package, pageUri, fixedPage)
                 End Using
