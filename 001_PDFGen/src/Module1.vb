@@ -13,6 +13,7 @@ Public Module Module1
     ''' is caught below and its stack trace shown on the console.
     ''' </summary>
     Sub Main(args As String())
+        Dim dataFile As String = ""
         Try
             Console.BackgroundColor = ConsoleColor.White
             Console.Clear()
@@ -23,7 +24,8 @@ Public Module Module1
             ' Drops the report type; the remaining arguments are rejoined with single spaces so a
             ' path with spaces, split up by the shell, becomes one path again.
             lstArgs.RemoveAt(0)
-            Dim sJsonobj As String = IO.File.ReadAllText(String.Join(" ", lstArgs.ToArray()).Trim)
+            dataFile = String.Join(" ", lstArgs.ToArray()).Trim
+            Dim sJsonobj As String = IO.File.ReadAllText(dataFile)
 
             ' An unrecognised report type matches no branch, so nothing is generated and no error
             ' is shown.
@@ -58,7 +60,8 @@ Public Module Module1
             ' Waits for Enter so the trace stays readable before the console closes.
             Console.ReadLine()
         Finally
-            File.Delete(args(0).ToString())
+            ' The data file is used once: it is removed whether or not the report was made.
+            If File.Exists(dataFile) Then File.Delete(dataFile)
         End Try
 
     End Sub
