@@ -51,7 +51,7 @@ Public Module Module1
             ElseIf args(0) = "MuhurthaReport" Then
                 callMuhurtham(sJson)
             End If
-            System.IO.File.Delete(args(0).ToString)
+            System.IO.File.Delete(args(1).ToString)
 
         Catch ex As Exception
             MsgBox(ex.ToString())
