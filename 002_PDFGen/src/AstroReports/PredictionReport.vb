@@ -46,7 +46,6 @@ Public Class PredictionReport
 
         Dim wtableForPrediction As Table = getpdftable_UserPrediction("prediction", PredictionObj)
         s.Blocks.Add(wtableForPrediction)
-        fdoc.Blocks.Add(s)
 
     End Sub
     Public Sub New(_Userinfodt As Object, _houseinfodt As Object, _planetinfodt As Object, _dbainfodt As Object, _rpinfodt As Object, _PredictionObj As Object, _img64 As MemoryStream)
