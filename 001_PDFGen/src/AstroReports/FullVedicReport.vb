@@ -290,6 +290,12 @@ Public Class FullVedicReport
 
 
         Dim myTR As New TableRow
+        mytc = New TableCell(FrstCol)
+        mytc.ColumnSpan = 2
+        myTR.Cells.Add(mytc)
+        mytrg.Rows.Add(myTR)
+
+        myTR = New TableRow
         Dim Ashtakatbl = getpdftable_Ashtaka(AshtakaDt)
         mytc = New TableCell(Ashtakatbl)
 
