@@ -263,8 +263,8 @@ Namespace AstroReports
 
             tblrw = New System.Windows.Documents.TableRow
             tblpara = New System.Windows.Documents.Paragraph(New System.Windows.Documents.Run("Yoga"))
-            tblcl.Padding = New System.Windows.Thickness(0, mylnspcng, 0, mylnspcng)
             tblcl = New System.Windows.Documents.TableCell(tblpara)
+            tblcl.Padding = New System.Windows.Thickness(0, mylnspcng, 0, mylnspcng)
             tblrw.Cells.Add(tblcl)
 
             tblpara = New System.Windows.Documents.Paragraph(New System.Windows.Documents.Run(": " & userInfoObj(0)("Yoga")))
