@@ -26,13 +26,14 @@ Namespace AstroReports
         Private _clientName As String
         Private _clientMobile As String
         Private _clientEmail As String
-        Private _clientAddress As String
+        Private _clientAddress As String = ""
         Private _Clientdetails As Object
 
         ''' <summary>
         ''' _paginator is assigned before any detail field is read, so paging still works if reading
-        ''' the details fails. A failure is only written to the console, and fields not yet reached
-        ''' stay Nothing; GetPage calls Trim on _clientAddress.
+        ''' the details fails. A null value reads as empty. A missing column is only written to the
+        ''' console, and fields not yet reached stay unset; _clientAddress starts empty, as GetPage
+        ''' calls Trim on it.
         ''' </summary>
         Public Sub New(ByVal flowDocument As FlowDocument, ByVal pageSize As Size, ByVal Clientdetails_dt As Object, ByVal FooterText As String)
 
@@ -47,12 +48,11 @@ Namespace AstroReports
                 Dim idp As IDocumentPaginatorSource = _flowDocument
                 _paginator = idp.DocumentPaginator
 
-                _clientName = Clientdetails_dt(0)("ClientName").ToString()
-                ' IIf evaluates both arguments, so ToString on the mobile value runs whatever the
-                ' test gives.
-                _clientMobile = IIf(Clientdetails_dt(0)("Mobile") = Nothing, "", Clientdetails_dt(0)("Mobile").ToString())
-                _clientAddress = Clientdetails_dt(0)("Address").ToString()
-                _clientEmail = Clientdetails_dt(0)("Email").ToString()
+                _clientName = Convert.ToString(Clientdetails_dt(0)("ClientName"))
+                ' If evaluates only the branch the test picks, so a null mobile is never converted.
+                _clientMobile = If(Clientdetails_dt(0)("Mobile") = Nothing, "", Clientdetails_dt(0)("Mobile").ToString())
+                _clientAddress = Convert.ToString(Clientdetails_dt(0)("Address"))
+                _clientEmail = Convert.ToString(Clientdetails_dt(0)("Email"))
 
                 ' A label prefix is added only when the value is not blank, and a blank value is
                 ' kept as it was.
@@ -60,10 +60,10 @@ Namespace AstroReports
                 _clientMobile = IIf(String.IsNullOrEmpty(_clientMobile.Trim), "", "Mobile : ") + _clientMobile
                 _clientEmail = IIf(String.IsNullOrEmpty(_clientEmail.Trim), "", "Email ID : ") + _clientEmail
 
-                _AstrlogerName = Clientdetails_dt(0)("AstrlogerName").ToString()
-                _AstrlogerAddress = Clientdetails_dt(0)("AstrlogerAddress").ToString()
-                _AstrlogerMobile = Clientdetails_dt(0)("AstrlogerMobile").ToString()
-                _AstrlogerEmail = Clientdetails_dt(0)("AstrlogerEmail").ToString()
+                _AstrlogerName = Convert.ToString(Clientdetails_dt(0)("AstrlogerName"))
+                _AstrlogerAddress = Convert.ToString(Clientdetails_dt(0)("AstrlogerAddress"))
+                _AstrlogerMobile = Convert.ToString(Clientdetails_dt(0)("AstrlogerMobile"))
+                _AstrlogerEmail = Convert.ToString(Clientdetails_dt(0)("AstrlogerEmail"))
 
             Catch ex As Exception
                 System.Console.WriteLine(ex.Message)
