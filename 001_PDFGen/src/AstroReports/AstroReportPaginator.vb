@@ -72,11 +72,19 @@ Namespace AstroReports
 
         End Sub
 
+        Private Declare Function DeleteObject Lib "gdi32.dll" (ByVal hObject As IntPtr) As Boolean
+
         ''' <summary>
-        ''' Converts a System.Drawing bitmap into a BitmapSource that a WPF Image can show.
+        ''' Converts a System.Drawing bitmap into a BitmapSource that a WPF Image can show. The
+        ''' BitmapSource keeps its own copy, so the GDI bitmap is deleted once it is made.
         ''' </summary>
         Public Function Bitmap2BitmapImage(ByVal bitmap As System.Drawing.Bitmap) As BitmapSource
-            Return System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(bitmap.GetHbitmap(), IntPtr.Zero, System.Windows.Int32Rect.Empty, System.Windows.Media.Imaging.BitmapSizeOptions.FromEmptyOptions())
+            Dim hBitmap As IntPtr = bitmap.GetHbitmap()
+            Try
+                Return System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, System.Windows.Int32Rect.Empty, System.Windows.Media.Imaging.BitmapSizeOptions.FromEmptyOptions())
+            Finally
+                DeleteObject(hBitmap)
+            End Try
         End Function
 
         Public Overrides ReadOnly Property IsPageCountValid() As Boolean
