@@ -133,7 +133,10 @@ Namespace AstroReports
             ' logo on the left, picture on the right, name at top centre, contact line at centre
             ' pushed down 30, address at the bottom.
             Dim image As New Image()
-            image.Source = Bitmap2BitmapImage(GetTortaDexLogo())
+            ' The logo is released once converted, so its file is not held open.
+            Using logo As System.Drawing.Image = GetTortaDexLogo()
+                image.Source = Bitmap2BitmapImage(logo)
+            End Using
             image.Height = 60
             image.Margin = New Thickness(0, 5, 0, 5)
             image.HorizontalAlignment = HorizontalAlignment.Left
