@@ -142,9 +142,8 @@ Module ReportsUtil
                 XpsConverter.Convert(xdoc, pdfPath, 0)
             End Using
         Catch ex As Exception
-            ' Errors only go to the console. The caller gets no exception and may find no PDF, in
-            ' which case OpenPdf quietly does nothing.
-            Console.WriteLine(ex.Message)
+            ' A failure is passed on, so the caller reports it and returns no path.
+            Throw
         End Try
     End Sub
 

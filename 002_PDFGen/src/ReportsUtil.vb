@@ -45,9 +45,9 @@ Module ReportsUtil
                 XpsConverter.Convert(xpsdoc, outpdf, 0)
             End Using
         Catch ex As Exception
-            ' A failure in writing or converting is only printed to the console. The caller is not
-            ' told, and the PDF may be absent.
-            Console.WriteLine(ex.Message)
+            ' A failure in writing or converting is passed on, so the caller reports it and
+            ' returns no path.
+            Throw
         End Try
 
     End Sub
