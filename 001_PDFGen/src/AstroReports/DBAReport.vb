@@ -374,10 +374,11 @@ Public Class DBAReport
 
                     ' Rows rowindex..cellindex are the bhuktis of the current dasa.
                     For k As Integer = rowindex To cellindex
-                        ' Reaching the end of the data skips the padding, the index advance and
-                        ' adding this block to the grid row.
+                        ' Data that ends partway through the last dasa ends the block at its last
+                        ' row; the block is then padded and added like the others.
                         If k = DasaBhuktidt.Length() Then
-                            GoTo NextColumn
+                            cellindex = k - 1
+                            Exit For
                         End If
                         Dim DasaBhuktiDataTR = New TableRow
                         ' Starting at index 3 reads Bhukti, Start Date, End Date and Period, in
@@ -414,8 +415,6 @@ Public Class DBAReport
                     cellindex += 9
                     Dim cell1 = New TableCell(DasaBhukti_inner_table)
                     DasaBhuktiTR.Cells.Add(cell1)
-
-NextColumn:
                 Next
                 ' The grid row is added even when it holds fewer than three blocks.
                 DasaBhuktiRG.Rows.Add(DasaBhuktiTR)
