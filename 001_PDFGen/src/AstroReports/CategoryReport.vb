@@ -253,7 +253,7 @@ Namespace AstroReports
                                    PrintLayout.A4.Size, userInfoObj, heading)
                 Return pdffilePath
             Catch ex As Exception
-                MsgBox("Error Generating Category Report")
+                MsgBox("Error Generating Category Report" & vbCrLf & ex.Message)
                 Return String.Empty
             End Try
 

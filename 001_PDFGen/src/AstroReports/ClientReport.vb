@@ -189,7 +189,7 @@ Public Class ClientReport
             ReportsUtil.SaveReport(tempFname, fdoc, PrintLayout.A4.Size, userInfoObj, infos)
             Return reportFname
         Catch ex As Exception
-            MsgBox("Error Generating Category Report")
+            MsgBox("Error Generating Category Report" & vbCrLf & ex.Message)
             Return String.Empty
         End Try
     End Function

@@ -202,7 +202,7 @@ Public Class ClientReport
         Catch ex As Exception
             ' Any failure, including folder creation, shows this message, and the empty string
             ' tells the caller no path was produced.
-            MsgBox("Error Generating Category Report",  , )
+            MsgBox("Error Generating Category Report" & vbCrLf & ex.Message,  , )
             Return String.Empty
         End Try
     End Function
