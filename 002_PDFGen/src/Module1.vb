@@ -25,7 +25,7 @@ Public Module Module1
             Console.ForegroundColor = ConsoleColor.Blue
             Console.Title = "ASTRO REPORT"
             Console.Write("      Generating Report Please wait ... ")
-            Dim sJson As String = File.ReadAllText(args(1).ToString)
+            Dim sJson As String = File.ReadAllText(args(1))
             ' An unrecognised report type matches no branch, so no report is built and no error is
             ' raised.
             If args(0) = "OnePageReport" Then
@@ -51,7 +51,7 @@ Public Module Module1
             ElseIf args(0) = "MuhurthaReport" Then
                 callMuhurtham(sJson)
             End If
-            System.IO.File.Delete(args(1).ToString)
+            System.IO.File.Delete(args(1))
 
         Catch ex As Exception
             MsgBox(ex.ToString())
@@ -60,47 +60,41 @@ Public Module Module1
     End Sub
 
     Private Sub callMuhurtham(sJsonobj As String)
-        Dim sJson As String = sJsonobj
-
         ' Each top-level value is itself a JSON string, so every section is deserialized a second
         ' time. Arrays come back as Object() and objects as dictionaries, and all access to them
         ' is late-bound.
-        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
+        Dim sections = New JavaScriptSerializer().Deserialize(Of Object)(sJsonobj)
 
-        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
-        Dim Oone_muhurthainfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("MuhurthaInfo")))
+        Dim userInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("UserInfo"))
+        Dim muhurthaInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("MuhurthaInfo"))
 
         ' UserInfo must be an array whose first element has an "Eventname" entry.
-        Dim testobj As New MuhurtamReport(Oone_userinfo, Oone_muhurthainfo, Oone_userinfo(0)("Eventname"))
-        Dim mhrtfilename As String = testobj.GenerateReport()
+        Dim report As New MuhurtamReport(userInfo, muhurthaInfo, userInfo(0)("Eventname"))
+        Dim mhrtfilename As String = report.GenerateReport()
         ReportsUtil.ViewFile(mhrtfilename)
     End Sub
 
     Private Sub CallClientReport(sJsonobj As String)
-        Dim sJson As String = sJsonobj
+        Dim sections = New JavaScriptSerializer().Deserialize(Of Object)(sJsonobj)
 
-        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
-
-        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
-        Dim Oone_ClientInfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("ClientInfo")))
+        Dim userInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("UserInfo"))
+        Dim clientInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("ClientInfo"))
 
 
-        Dim testobj As New ClientReport(Oone_userinfo, Oone_ClientInfo)
-        Dim ClientReportPath As String = testobj.GenerateReport()
+        Dim report As New ClientReport(userInfo, clientInfo)
+        Dim ClientReportPath As String = report.GenerateReport()
         ReportsUtil.ViewFile(ClientReportPath)
     End Sub
 
     Private Sub CallCategoryReport(sJsonobj As String)
-        Dim sJson As String = sJsonobj
+        Dim sections = New JavaScriptSerializer().Deserialize(Of Object)(sJsonobj)
 
-        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
-
-        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
-        Dim Oone_CategoryInfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("CategoryInfo")))
+        Dim userInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("UserInfo"))
+        Dim categoryInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("CategoryInfo"))
 
 
-        Dim testobj As New CategoryReport(Oone_userinfo, Oone_CategoryInfo)
-        Dim CategoryReportPath As String = testobj.GenerateReport()
+        Dim report As New CategoryReport(userInfo, categoryInfo)
+        Dim CategoryReportPath As String = report.GenerateReport()
         ReportsUtil.ViewFile(CategoryReportPath)
     End Sub
 
@@ -114,18 +108,18 @@ Public Module Module1
         chartImage = Base64StringToMemoryStream(strsplit(2))
         Dim sJson As String = strsplit(0)
 
-        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
+        Dim sections = New JavaScriptSerializer().Deserialize(Of Object)(sJson)
 
-        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
-        Dim Oone_houseinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("HouseInfo")))
-        Dim Oone_planetinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("PlanetInfo")))
-        Dim Oone_anataradbainfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("AntaraDBAInfo")))
-        Dim Oone_rpinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("RPInfo")))
+        Dim userInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("UserInfo"))
+        Dim houseInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("HouseInfo"))
+        Dim planetInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("PlanetInfo"))
+        Dim antaraDBAInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("AntaraDBAInfo"))
+        Dim rpInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("RPInfo"))
 
 
-        Dim testobj As New OnePageReport(Oone_userinfo, Oone_houseinfo, Oone_planetinfo,
-                                             Oone_anataradbainfo, Oone_rpinfo, chartImage)
-        Dim OnepagefilenamePath As String = testobj.GenerateReport()
+        Dim report As New OnePageReport(userInfo, houseInfo, planetInfo,
+                                             antaraDBAInfo, rpInfo, chartImage)
+        Dim OnepagefilenamePath As String = report.GenerateReport()
         ReportsUtil.ViewFile(OnepagefilenamePath)
     End Sub
 
@@ -134,15 +128,15 @@ Public Module Module1
         Dim strsplit As String() = sJsonobj.Split(delimiter)
         Dim sJson As String = strsplit(0)
 
-        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
+        Dim sections = New JavaScriptSerializer().Deserialize(Of Object)(sJson)
 
-        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
-        Dim Oone_dasa = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Dasa")))
-        Dim Oone_antara = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Antara")))
-        Dim Oone_sukshma = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Sukshma")))
+        Dim userInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("UserInfo"))
+        Dim dasa = New JavaScriptSerializer().Deserialize(Of Object)(sections("Dasa"))
+        Dim antara = New JavaScriptSerializer().Deserialize(Of Object)(sections("Antara"))
+        Dim sukshma = New JavaScriptSerializer().Deserialize(Of Object)(sections("Sukshma"))
 
-        Dim testobj As New DBAReport(Oone_userinfo, Oone_dasa, Oone_antara, Oone_sukshma)
-        Dim DBAReportFilePath As String = testobj.GenerateReport()
+        Dim report As New DBAReport(userInfo, dasa, antara, sukshma)
+        Dim DBAReportFilePath As String = report.GenerateReport()
         ReportsUtil.ViewFile(DBAReportFilePath)
     End Sub
 
@@ -152,34 +146,34 @@ Public Module Module1
         chartImage = Base64StringToMemoryStream(strsplit(2))
         Dim sJson As String = strsplit(0)
 
-        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
+        Dim sections = New JavaScriptSerializer().Deserialize(Of Object)(sJson)
 
-        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
-        Dim Oone_Personality = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Personality")))
+        Dim userInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("UserInfo"))
+        Dim personality = New JavaScriptSerializer().Deserialize(Of Object)(sections("Personality"))
 
-        Dim testobj As New PersonalityReport(Oone_userinfo, Oone_Personality, chartImage)
-        Dim PersonalityReportFilePath As String = testobj.GenerateReport()
+        Dim report As New PersonalityReport(userInfo, personality, chartImage)
+        Dim PersonalityReportFilePath As String = report.GenerateReport()
         ReportsUtil.ViewFile(PersonalityReportFilePath)
     End Sub
 
     Private Sub CallPredictionReport(sJsonobj As String)
         Dim strsplit As String() = sJsonobj.Split(delimiter)
-        Dim CImage As MemoryStream
-        CImage = Base64StringToMemoryStream(strsplit(2))
+        Dim chartImage As MemoryStream
+        chartImage = Base64StringToMemoryStream(strsplit(2))
         Dim sJson As String = strsplit(0)
 
-        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
+        Dim sections = New JavaScriptSerializer().Deserialize(Of Object)(sJson)
 
-        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
-        Dim Oone_houseinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("HouseInfo")))
-        Dim Oone_planetinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("PlanetInfo")))
-        Dim Oone_anataradbainfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("AntaraDBAInfo")))
-        Dim Oone_rpinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("RPInfo")))
-        Dim Oone_prediction = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Prediction")))
+        Dim userInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("UserInfo"))
+        Dim houseInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("HouseInfo"))
+        Dim planetInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("PlanetInfo"))
+        Dim antaraDBAInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("AntaraDBAInfo"))
+        Dim rpInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("RPInfo"))
+        Dim prediction = New JavaScriptSerializer().Deserialize(Of Object)(sections("Prediction"))
 
-        Dim testobj As New PredictionReport(Oone_userinfo, Oone_houseinfo, Oone_planetinfo,
-                                             Oone_anataradbainfo, Oone_rpinfo, Oone_prediction, CImage)
-        Dim PredictionReportFilePath As String = testobj.GenerateReport()
+        Dim report As New PredictionReport(userInfo, houseInfo, planetInfo,
+                                             antaraDBAInfo, rpInfo, prediction, chartImage)
+        Dim PredictionReportFilePath As String = report.GenerateReport()
         ReportsUtil.ViewFile(PredictionReportFilePath)
     End Sub
 
@@ -189,27 +183,27 @@ Public Module Module1
         ' Images are passed in the order they appear in the file. The JSON at index 0 and the
         ' empty gaps between delimiter characters are skipped.
         Dim ChartImages As List(Of MemoryStream) = Base64StringToMemoryStreamList(strsplit)
-        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
+        Dim sections = New JavaScriptSerializer().Deserialize(Of Object)(sJson)
 
-        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
-        Dim Oone_houseinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("HouseInfo")))
-        Dim Oone_planetinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("PlanetInfo")))
+        Dim userInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("UserInfo"))
+        Dim houseInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("HouseInfo"))
+        Dim planetInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("PlanetInfo"))
         ' The fourth and ninth constructor arguments are both read from the "Antara" key.
-        Dim Oone_antarainfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Antara")))
-        Dim Oone_rpinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("RPInfo")))
+        Dim antaraInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("Antara"))
+        Dim rpInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("RPInfo"))
 
-        Dim Oone_prediction = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Prediction")))
-        Dim Oone_personality = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Personality")))
+        Dim prediction = New JavaScriptSerializer().Deserialize(Of Object)(sections("Prediction"))
+        Dim personality = New JavaScriptSerializer().Deserialize(Of Object)(sections("Personality"))
 
-        Dim Oone_Dasa = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Dasa")))
-        Dim Oone_Antara = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Antara")))
-        Dim Oone_Sukshma = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Sukshma")))
+        Dim dasa = New JavaScriptSerializer().Deserialize(Of Object)(sections("Dasa"))
+        Dim antara = New JavaScriptSerializer().Deserialize(Of Object)(sections("Antara"))
+        Dim sukshma = New JavaScriptSerializer().Deserialize(Of Object)(sections("Sukshma"))
 
 
-        Dim KpReport As New FullKPReport(Oone_userinfo, Oone_houseinfo, Oone_planetinfo,
-                                         Oone_antarainfo, Oone_rpinfo, Oone_prediction,
-                                         Oone_personality, Oone_Dasa,
-                                         Oone_Antara, Oone_Sukshma, ChartImages)
+        Dim KpReport As New FullKPReport(userInfo, houseInfo, planetInfo,
+                                         antaraInfo, rpInfo, prediction,
+                                         personality, dasa,
+                                         antara, sukshma, ChartImages)
         Dim KpReportPath As String = KpReport.GenerateReport()
         ReportsUtil.ViewFile(KpReportPath)
     End Sub
@@ -218,28 +212,28 @@ Public Module Module1
         Dim strsplit As String() = sJsonobj.Split(delimiter)
         Dim sJson As String = strsplit(0)
         Dim ChartImages As List(Of MemoryStream) = Base64StringToMemoryStreamList(strsplit)
-        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
+        Dim sections = New JavaScriptSerializer().Deserialize(Of Object)(sJson)
 
-        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
-        Dim Oone_houseinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("HouseInfo")))
-        Dim Oone_planetinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("PlanetInfo")))
+        Dim userInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("UserInfo"))
+        Dim houseInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("HouseInfo"))
+        Dim planetInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("PlanetInfo"))
         ' The fourth and eleventh constructor arguments are both read from the "Antara" key.
-        Dim Oone_antarainfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Antara")))
-        Dim Oone_rpinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("RPInfo")))
+        Dim antaraInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("Antara"))
+        Dim rpInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("RPInfo"))
 
-        Dim Oone_prediction = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Prediction")))
-        Dim Oone_personality = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Personality")))
+        Dim prediction = New JavaScriptSerializer().Deserialize(Of Object)(sections("Prediction"))
+        Dim personality = New JavaScriptSerializer().Deserialize(Of Object)(sections("Personality"))
 
-        Dim Oone_Dasa = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Dasa")))
-        Dim Oone_Antara = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Antara")))
-        Dim Oone_Sukshma = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Sukshma")))
-        Dim Oone_Saptaka = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Saptaka")))
-        Dim Oone_Astaka = New JavaScriptSerializer().Deserialize(Of Object)((Oone("Astaka")))
+        Dim dasa = New JavaScriptSerializer().Deserialize(Of Object)(sections("Dasa"))
+        Dim antara = New JavaScriptSerializer().Deserialize(Of Object)(sections("Antara"))
+        Dim sukshma = New JavaScriptSerializer().Deserialize(Of Object)(sections("Sukshma"))
+        Dim saptaka = New JavaScriptSerializer().Deserialize(Of Object)(sections("Saptaka"))
+        Dim astaka = New JavaScriptSerializer().Deserialize(Of Object)(sections("Astaka"))
 
-        Dim VedicReport As New FullVedicReport(Oone_userinfo, Oone_houseinfo, Oone_planetinfo,
-                                               Oone_antarainfo, Oone_rpinfo, Oone_prediction,
-                                               Oone_personality, Oone_Dasa,
-                                               Oone_Antara, Oone_Sukshma, Oone_Saptaka, Oone_Astaka,
+        Dim VedicReport As New FullVedicReport(userInfo, houseInfo, planetInfo,
+                                               antaraInfo, rpInfo, prediction,
+                                               personality, dasa,
+                                               antara, sukshma, saptaka, astaka,
                                                ChartImages)
         Dim VedicReportPath As String = VedicReport.GenerateReport()
         ReportsUtil.ViewFile(VedicReportPath)
@@ -249,15 +243,15 @@ Public Module Module1
         Dim strsplit As String() = sJsonobj.Split(delimiter)
         Dim sJson As String = strsplit(0)
         Dim ChartImages As List(Of MemoryStream) = Base64StringToMemoryStreamList(strsplit)
-        Dim Oone = New JavaScriptSerializer().Deserialize(Of Object)(sJson.ToString)
+        Dim sections = New JavaScriptSerializer().Deserialize(Of Object)(sJson)
 
-        Dim Oone_userinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("UserInfo")))
-        Dim Oone_prospectinfo = New JavaScriptSerializer().Deserialize(Of Object)((Oone("ProspectInfo")))
+        Dim userInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("UserInfo"))
+        Dim prospectInfo = New JavaScriptSerializer().Deserialize(Of Object)(sections("ProspectInfo"))
 
         ' "MatchNotes" on the first UserInfo element is an array whose items are joined with
         ' single spaces into one text.
-        Dim MatchmakingReportPath As New MatchMakingReport(Oone_userinfo, Oone_prospectinfo, String.Join(" ", Oone_userinfo(0)("MatchNotes")), ChartImages)
-        Dim MatchReportPath As String = MatchmakingReportPath.GenerateReport()
+        Dim report As New MatchMakingReport(userInfo, prospectInfo, String.Join(" ", userInfo(0)("MatchNotes")), ChartImages)
+        Dim MatchReportPath As String = report.GenerateReport()
         ReportsUtil.ViewFile(MatchReportPath)
     End Sub
 
@@ -267,8 +261,7 @@ Public Module Module1
     ''' </summary>
     Public Function Base64StringToMemoryStream(base64String As String) As MemoryStream
         Dim bytes As Byte() = Convert.FromBase64String(base64String)
-        Dim stream As MemoryStream = New MemoryStream(bytes)
-        Return stream
+        Return New MemoryStream(bytes)
     End Function
 
     ''' <summary>
@@ -279,13 +272,13 @@ Public Module Module1
     Public Function Base64StringToMemoryStreamList(base64String As String()) As List(Of MemoryStream)
         Dim memoryStreamList As New List(Of MemoryStream)
         Dim i As Integer = 0
-        For Each symbolicImage As String In base64String
+        For Each segment As String In base64String
             ' Or evaluates both sides, which is harmless here because neither side has a side
             ' effect.
-            If i = 0 Or symbolicImage = "" Then
+            If i = 0 Or segment = "" Then
                 i = i + 1
             Else
-                memoryStreamList.Add(Base64StringToMemoryStream(symbolicImage))
+                memoryStreamList.Add(Base64StringToMemoryStream(segment))
             End If
 
         Next
