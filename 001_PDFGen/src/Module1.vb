@@ -72,28 +72,25 @@ Public Module Module1
     ''' time. The value must be a string for the late-bound Deserialize call to accept it.
     ''' </summary>
     Private Sub callMuhurtham(ByVal sJsonobj As String)
-        Dim jsonstring = sJsonobj
-        Dim dobj1 = New JavaScriptSerializer().Deserialize(Of Object)(jsonstring.ToString())
-        Dim dUserInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj1("UserInfo"))
-        Dim muhurthainfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj1("MuhurthaInfo"))
+        Dim dobj = New JavaScriptSerializer().Deserialize(Of Object)(sJsonobj)
+        Dim dUserInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("UserInfo"))
+        Dim muhurthainfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("MuhurthaInfo"))
         ' UserInfo is an array; the event name comes from its first element only.
         Dim muhurtharpt = New AstroReports.MuhurtamReport(dUserInfo, muhurthainfo, dUserInfo(0)("Eventname"))
         ReportsUtil.ViewFile(muhurtharpt.GenerateReport())
     End Sub
 
     Private Sub CallClientReport(ByVal sJsonobj As String)
-        Dim jsonstring = sJsonobj
-        Dim dobj1 = New JavaScriptSerializer().Deserialize(Of Object)(jsonstring.ToString())
-        Dim dUserInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj1("UserInfo"))
-        Dim ClientInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj1("ClientInfo"))
+        Dim dobj = New JavaScriptSerializer().Deserialize(Of Object)(sJsonobj)
+        Dim dUserInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("UserInfo"))
+        Dim ClientInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("ClientInfo"))
         Dim clientrpt = New AstroReports.ClientReport(dUserInfo, ClientInfo)
         ReportsUtil.ViewFile(clientrpt.GenerateReport())
     End Sub
     Private Sub CallCategoryReport(ByVal sJsonobj As String)
-        Dim jsonstring = sJsonobj
-        Dim dobj1 = New JavaScriptSerializer().Deserialize(Of Object)(jsonstring.ToString())
-        Dim dUserInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj1("UserInfo"))
-        Dim categorydata = New JavaScriptSerializer().Deserialize(Of Object)(dobj1("CategoryInfo"))
+        Dim dobj = New JavaScriptSerializer().Deserialize(Of Object)(sJsonobj)
+        Dim dUserInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("UserInfo"))
+        Dim categorydata = New JavaScriptSerializer().Deserialize(Of Object)(dobj("CategoryInfo"))
         Dim categoryreport = New AstroReports.CategoryReport(dUserInfo, categorydata)
         ReportsUtil.ViewFile(categoryreport.GenerateReport())
     End Sub
@@ -104,7 +101,7 @@ Public Module Module1
         ' the chart image is at index 2. A file without that segment throws here.
         Dim chartStream As MemoryStream = Base64StringToMemoryStream(arrayresponse(2))
         Dim jsonstring = arrayresponse(0)
-        Dim dobj = New JavaScriptSerializer().Deserialize(Of Object)(jsonstring.ToString())
+        Dim dobj = New JavaScriptSerializer().Deserialize(Of Object)(jsonstring)
         Dim dUserInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("UserInfo"))
         Dim dHouseInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("HouseInfo"))
         Dim dPlanetInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("PlanetInfo"))
@@ -119,19 +116,19 @@ Public Module Module1
         ' Only the JSON segment is used; any image segments are ignored.
         Dim arrayresponse = sJsonobj.Split(delimiter)
         Dim jsonstring = arrayresponse(0)
-        Dim dobj = New JavaScriptSerializer().Deserialize(Of Object)(jsonstring.ToString())
+        Dim dobj = New JavaScriptSerializer().Deserialize(Of Object)(jsonstring)
         Dim dUserInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("UserInfo"))
         Dim dbainfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("Dasa"))
-        Dim mantarainfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("Antara"))
+        Dim antarainfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("Antara"))
         Dim sukshmainfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("Sukshma"))
-        Dim dbardpt = New AstroReports.DBAReport(dUserInfo, dbainfo, mantarainfo, sukshmainfo)
-        ReportsUtil.ViewFile(dbardpt.GenerateReport())
+        Dim dbarpt = New AstroReports.DBAReport(dUserInfo, dbainfo, antarainfo, sukshmainfo)
+        ReportsUtil.ViewFile(dbarpt.GenerateReport())
     End Sub
     Private Sub CallpersonalityReport(ByVal sJsonobj As String)
         Dim arrayresponse = sJsonobj.Split(delimiter)
         Dim chartStream As MemoryStream = Base64StringToMemoryStream(arrayresponse(2))
         Dim jsonstring = arrayresponse(0)
-        Dim dobj = New JavaScriptSerializer().Deserialize(Of Object)(jsonstring.ToString())
+        Dim dobj = New JavaScriptSerializer().Deserialize(Of Object)(jsonstring)
         Dim dUserInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("UserInfo"))
         Dim dPersonalityInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("Personality"))
         Dim personalityrpt = New AstroReports.PersonalityReport(dUserInfo, dPersonalityInfo, chartStream)
@@ -142,7 +139,7 @@ Public Module Module1
         Dim arrayresponse = sJsonobj.Split(delimiter)
         Dim chartStream As MemoryStream = Base64StringToMemoryStream(arrayresponse(2))
         Dim jsonstring = arrayresponse(0)
-        Dim dobj = New JavaScriptSerializer().Deserialize(Of Object)(jsonstring.ToString())
+        Dim dobj = New JavaScriptSerializer().Deserialize(Of Object)(jsonstring)
         Dim dUserInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("UserInfo"))
         Dim dHouseInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("HouseInfo"))
         Dim dPlanetInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("PlanetInfo"))
@@ -159,7 +156,7 @@ Public Module Module1
         ' Every segment except the JSON one becomes an image stream, in file order, with empty
         ' pieces skipped.
         Dim lstMemorystream = Base64StringToMemoryStreamList(arrayresponse)
-        Dim dobj = New JavaScriptSerializer().Deserialize(Of Object)(jsonstring.ToString())
+        Dim dobj = New JavaScriptSerializer().Deserialize(Of Object)(jsonstring)
         Dim dUserInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("UserInfo"))
         Dim dHouseInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("HouseInfo"))
         Dim dPlanetInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("PlanetInfo"))
@@ -171,15 +168,15 @@ Public Module Module1
         ' Antara is read a second time and passed in a separate argument position from dantara.
         Dim dantra = New JavaScriptSerializer().Deserialize(Of Object)(dobj("Antara"))
         Dim dsukshma = New JavaScriptSerializer().Deserialize(Of Object)(dobj("Sukshma"))
-        Dim dpredrpt = New AstroReports.FullKPReport(dUserInfo, dHouseInfo, dPlanetInfo, dantara, drpInfo, dpredInfo, dPersonalityInfo, ddasa, dantra, dsukshma, lstMemorystream)
-        ReportsUtil.ViewFile(dpredrpt.GenerateReport())
+        Dim kpReport = New AstroReports.FullKPReport(dUserInfo, dHouseInfo, dPlanetInfo, dantara, drpInfo, dpredInfo, dPersonalityInfo, ddasa, dantra, dsukshma, lstMemorystream)
+        ReportsUtil.ViewFile(kpReport.GenerateReport())
     End Sub
 
     Private Sub CallVedicFullpageReport(ByVal sJsonobj As String)
         Dim arrayresponse = sJsonobj.Split(delimiter)
         Dim jsonstring = arrayresponse(0)
         Dim lstMemorystream = Base64StringToMemoryStreamList(arrayresponse)
-        Dim dobj = New JavaScriptSerializer().Deserialize(Of Object)(jsonstring.ToString())
+        Dim dobj = New JavaScriptSerializer().Deserialize(Of Object)(jsonstring)
 
         Dim dUserInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("UserInfo"))
         Dim dHouseInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("HouseInfo"))
@@ -193,20 +190,20 @@ Public Module Module1
         Dim dsukshma = New JavaScriptSerializer().Deserialize(Of Object)(dobj("Sukshma"))
         Dim psaptaka = New JavaScriptSerializer().Deserialize(Of Object)(dobj("Saptaka"))
         Dim pastaka = New JavaScriptSerializer().Deserialize(Of Object)(dobj("Astaka"))
-        Dim dpredrpt = New AstroReports.FullVedicReport(dUserInfo, dHouseInfo, dPlanetInfo, dantara, drpInfo, dpredInfo, dPersonalityInfo, ddasa, dantra, dsukshma, psaptaka, pastaka, lstMemorystream)
-        ReportsUtil.ViewFile(dpredrpt.GenerateReport())
+        Dim vedicReport = New AstroReports.FullVedicReport(dUserInfo, dHouseInfo, dPlanetInfo, dantara, drpInfo, dpredInfo, dPersonalityInfo, ddasa, dantra, dsukshma, psaptaka, pastaka, lstMemorystream)
+        ReportsUtil.ViewFile(vedicReport.GenerateReport())
     End Sub
 
     Sub CallMatchMakingReport(ByVal sJsonobj As String)
         Dim arrayresponse = sJsonobj.Split(delimiter)
         Dim jsonstring = arrayresponse(0)
         Dim lstMemorystream = Base64StringToMemoryStreamList(arrayresponse)
-        Dim dobj = New JavaScriptSerializer().Deserialize(Of Object)(jsonstring.ToString())
+        Dim dobj = New JavaScriptSerializer().Deserialize(Of Object)(jsonstring)
         Dim dUserInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("UserInfo"))
         Dim dProspectInfo = New JavaScriptSerializer().Deserialize(Of Object)(dobj("ProspectInfo"))
         ' MatchNotes from the first UserInfo entry is joined with single spaces into one string.
-        Dim dprodrpt = New AstroReports.MatchMakingReport(dUserInfo, dProspectInfo, String.Join(" ", dUserInfo(0)("MatchNotes")), lstMemorystream)
-        ReportsUtil.ViewFile(dprodrpt.GenerateReport())
+        Dim matchReport = New AstroReports.MatchMakingReport(dUserInfo, dProspectInfo, String.Join(" ", dUserInfo(0)("MatchNotes")), lstMemorystream)
+        ReportsUtil.ViewFile(matchReport.GenerateReport())
     End Sub
 
 
