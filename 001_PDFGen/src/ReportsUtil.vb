@@ -301,21 +301,21 @@ Module ReportsUtil
     ''' <param name="extension">Storage for the open verb key name. The name can be the file name extension (for example, ".html") or the Prog ID (for example, "htmlfile"). </param>
     ''' <returns>A string containing the default application path.</returns>
     Private Function AssocQueryString(association As AssocStr, extension As String) As String
-        Dim pcchOut As UInteger = CUInt(0)
+        Dim pcchOut As UInteger = 0
         ' With no output buffer, success is reported as S_FALSE (1), and pcchOut receives the
         ' required length including the terminating null.
-        Dim pidOut As UInteger = AssocQueryString(AssocF.None, association, extension, "open", Nothing, pcchOut)
-        If pidOut <> CInt(1) Then
-            Throw New InvalidOperationException("Could not determine associated string, unable to get the required buffer length. Error code: " & pidOut)
+        Dim result As UInteger = AssocQueryString(AssocF.None, association, extension, "open", Nothing, pcchOut)
+        If result <> 1 Then
+            Throw New InvalidOperationException("Could not determine associated string, unable to get the required buffer length. Error code: " & result)
         End If
 
         Dim pszOut As System.Text.StringBuilder = New System.Text.StringBuilder(CInt(pcchOut))
         ' The second call fills the buffer, and success here is S_OK (0). Both calls use the
         ' "open" verb.
-        pidOut = AssocQueryString(AssocF.None, association, extension, "open", pszOut, pcchOut)
+        result = AssocQueryString(AssocF.None, association, extension, "open", pszOut, pcchOut)
 
-        If CUInt(pidOut) <> CInt(0) Then
-            Throw New InvalidOperationException("Could not determine associated string. Error code: " & pidOut)
+        If result <> 0 Then
+            Throw New InvalidOperationException("Could not determine associated string. Error code: " & result)
         End If
 
         Return pszOut.ToString()

@@ -29,8 +29,8 @@ Module ReportsUtil
                 Using tempxpsdoc As XpsDocument = New XpsDocument(xpsPackage, CompressionOption.Maximum)
                     Using xpsDoc As XpsDocument = New XpsDocument(xpsPackage)
                         Dim writer As XpsDocumentWriter = XpsDocument.CreateXpsDocumentWriter(xpsDoc)
-                        Dim rpt As PDFGen.AstroReports.AstroReportPaginator = New AstroReportPaginator(fdoc, pgSize, Clientdetails_dt, FooterText)
-                        writer.Write(rpt)
+                        Dim paginator As PDFGen.AstroReports.AstroReportPaginator = New AstroReportPaginator(fdoc, pgSize, Clientdetails_dt, FooterText)
+                        writer.Write(paginator)
                     End Using
                 End Using
             End Using
@@ -104,16 +104,16 @@ Module ReportsUtil
         Dim pdfFile As String = Path.Combine(dirname, $"{filename}.pdf")
 
         ' Only whether each lookup throws decides the flags.
-        Dim pgfilePath = String.Empty
+        Dim exeName = String.Empty
         Try
-            pgfilePath = GetAssociatedEXE(pdfFile)
+            exeName = GetAssociatedEXE(pdfFile)
             canOpenPDF = True
         Catch ex As Exception
             canOpenPDF = False
         End Try
 
         Try
-            pgfilePath = GetAssociatedEXE(xpsFile)
+            exeName = GetAssociatedEXE(xpsFile)
             canOpenXPS = True
         Catch ex As Exception
             canOpenXPS = False
@@ -126,10 +126,10 @@ Module ReportsUtil
 #Region "SELECTIVELY GET APPLICATION/PROGRAMS ASSOCIATED WITH FILES"
     Public Function GetExecutable(filepath As String) As String
         ' 260 is MAX_PATH, the buffer size FindExecutable expects for the result.
-        Dim pdfreaders As StringBuilder = New StringBuilder(260)
+        Dim buffer As StringBuilder = New StringBuilder(260)
         Dim filename As String = Path.GetFileName(filepath)
         Dim dirname = Path.GetDirectoryName(filepath)
-        Dim result = FindExecutable(filename, dirname, pdfreaders)
+        Dim result = FindExecutable(filename, dirname, buffer)
 
         'raw numbers to compare responses -- it can come back like this
         Select Case result.ToInt32
@@ -142,14 +142,14 @@ Module ReportsUtil
             Case 32 : Throw New ApplicationException("DLL not found")
             Case Is < 32 : Throw New ApplicationException(String.Format("Unknown error #{0}", result.ToInt32))
             Case Else
-                Return pdfreaders.ToString()
+                Return buffer.ToString()
         End Select
     End Function
     Private Function GetAssociatedApp(ext As String) As String
         ' HKCR\<ext> holds the ProgID, and HKCR\<ProgID>\shell\open\command holds the command. An
         ' empty string is returned when either is missing.
-        Dim noDot = String.Format("HKEY_CLASSES_ROOT\{0}", ext)
-        Dim defaultApp = CStr(Registry.GetValue(noDot, String.Empty, String.Empty))
+        Dim extKey = String.Format("HKEY_CLASSES_ROOT\{0}", ext)
+        Dim defaultApp = CStr(Registry.GetValue(extKey, String.Empty, String.Empty))
 
         If Not String.IsNullOrEmpty(defaultApp) Then
             Dim defaultCmd = String.Format("HKEY_CLASSES_ROOT\{0}\shell\open\command", defaultApp)
@@ -183,20 +183,20 @@ Module ReportsUtil
 
     Private Function AssocQueryString(association As AssocStr, ByVal [extension] As String) As String
         Dim pcchOut As UInteger = 0
-        Dim pszOut As UInteger = AssocQueryString(AssocF.None, [association], [extension], "open", Nothing, pcchOut)
+        Dim result As UInteger = AssocQueryString(AssocF.None, [association], [extension], "open", Nothing, pcchOut)
 
         ' When the pszOut parameter is NULL, and the function resolves the string, the return value is S_FALSE. http://msdn.microsoft.com/en-us/library/windows/desktop/bb762471(v=vs.85).aspx
-        If pszOut <> 1 Then
-            Throw New InvalidOperationException("Could not determine associated string, unable to get the required buffer length. Error code: " & pszOut)
+        If result <> 1 Then
+            Throw New InvalidOperationException("Could not determine associated string, unable to get the required buffer length. Error code: " & result)
         End If
 
         ' The buffer is sized from the length reported by the first call.
         Dim pszOutSB = New StringBuilder(CInt(pcchOut))
-        pszOut = AssocQueryString(AssocF.None, [association], [extension], "open", pszOutSB, pcchOut)
+        result = AssocQueryString(AssocF.None, [association], [extension], "open", pszOutSB, pcchOut)
 
         ' When the pszOut parameter is not NULL, and the function resolves the string, the return value is S_OK. http://msdn.microsoft.com/en-us/library/windows/desktop/bb762471(v=vs.85).aspx
-        If pszOut <> 0 Then
-            Throw New InvalidOperationException("Could not determine associated string. Error code: " & pszOut)
+        If result <> 0 Then
+            Throw New InvalidOperationException("Could not determine associated string. Error code: " & result)
         End If
 
         Return pszOutSB.ToString()
