@@ -29,16 +29,15 @@ Public Class ClientReport
     Private Function EnsureAstroReportsFolder() As String
         ' If USERPROFILE is unset, Path.Combine receives Nothing and throws.
         Dim UserDir As String = Environment.GetEnvironmentVariable("USERPROFILE")
-        Dim BDDDBPath As String = IO.Path.Combine(UserDir, "AstroReports")
-        If Not Directory.Exists(BDDDBPath) Then
-            Directory.CreateDirectory(BDDDBPath)
+        Dim reportsFolder As String = IO.Path.Combine(UserDir, "AstroReports")
+        If Not Directory.Exists(reportsFolder) Then
+            Directory.CreateDirectory(reportsFolder)
         End If
-        Return BDDDBPath
+        Return reportsFolder
     End Function
 
     Private Function getpdftable_clientsreport(ByVal pgwidth As Integer) As Table
         Dim tbl As New Table
-        Dim tblcellwidth As Integer
         Dim col As TableColumn
         col = New TableColumn() : col.Width = New GridLength(620) : tbl.Columns.Add(col)
         ' The page width must exceed 750 for this column to get a positive width.
@@ -115,7 +114,7 @@ Public Class ClientReport
         ' must expose every key here, including "Slno" and "Date & Time of Birth".
         Dim strName As String() = {"Slno", "Client", "Gender", "Date & Time of Birth", "Place", "No. of HC Qn.", "No. of KP Qn."}
         For idx As Integer = 0 To strArr.Length - 1
-            Dim para As Paragraph = New Paragraph(New Run(strArr(idx).ToString))
+            Dim para As Paragraph = New Paragraph(New Run(strArr(idx)))
             para.Foreground = New SolidColorBrush(Colors.Black)
             para.FontFamily = New FontFamily("Tahoma")
             para.FontSize = 14
@@ -183,10 +182,10 @@ Public Class ClientReport
             ' The page size must be set before this call, because DefineBody reads fdoc.PageWidth.
             DefineBody()
 
-            Dim reportFname As String = IO.Path.Combine(Me(""), fn)
-            Dim tempFname As String = IO.Path.Combine(Me(""), IO.Path.GetFileNameWithoutExtension(fn) & ".xps")
-            Dim infos As String = ""
-            ReportsUtil.SaveReport(tempFname, fdoc, PrintLayout.A4.Size, userInfoObj, infos)
+            Dim reportFname As String = IO.Path.Combine(AstrologerReportsFolder(""), fn)
+            Dim tempFname As String = IO.Path.Combine(AstrologerReportsFolder(""), IO.Path.GetFileNameWithoutExtension(fn) & ".xps")
+            Dim footerText As String = ""
+            ReportsUtil.SaveReport(tempFname, fdoc, PrintLayout.A4.Size, userInfoObj, footerText)
             Return reportFname
         Catch ex As Exception
             MsgBox("Error Generating Category Report" & vbCrLf & ex.Message)

@@ -66,7 +66,7 @@ Public Class ClientReport
 
         trow = New TableRow()
         ' ClientObj must support .length and indexing by row, then by field name.
-        tcell = New TableCell(getpdftable_Client((ClientObj)))
+        tcell = New TableCell(getpdftable_Client(ClientObj))
         ' Spanning both columns lets the client table sit under the title and date cells.
         tcell.ColumnSpan = 2
         tcell.Padding = New Thickness(2, 0, 2, 2)
@@ -109,10 +109,10 @@ Public Class ClientReport
         ' These are the field names read from each client row, and they differ from the captions
         ' at "Slno" and "Date & Time of Birth". Both arrays must keep the same length and order,
         ' or headings and values will be misaligned.
-        Dim dck As String() = {"Slno", "Client", "Gender", "Date & Time of Birth", "Place", "No. of HC Qn.", "No. of KP Qn."}
+        Dim fieldNames As String() = {"Slno", "Client", "Gender", "Date & Time of Birth", "Place", "No. of HC Qn.", "No. of KP Qn."}
 
         For i As Integer = 0 To caption.Length - 1
-            Dim regprn As New Paragraph(New Run(caption(i).ToString()))
+            Dim regprn As New Paragraph(New Run(caption(i)))
             regprn.Foreground = New SolidColorBrush(Colors.Black)
             regprn.FontFamily = New FontFamily("Tahoma")
             regprn.FontSize = 14
@@ -129,18 +129,18 @@ Public Class ClientReport
         For rcount As Integer = 0 To DisplayTable_Categories.length - 1
 
             trow = New TableRow()
-            For count As Integer = 0 To dck.Length - 1
-                ' This lookup is late-bound. Each row must expose every key in dck, and a missing
-                ' key or a Nothing value throws, which ends in the message in GenerateReport.
-                Dim fstr As String = DisplayTable_Categories(rcount)(dck(count)).ToString()
+            For count As Integer = 0 To fieldNames.Length - 1
+                ' This lookup is late-bound. Each row must expose every key in fieldNames, and a
+                ' missing key or a Nothing value throws, which ends in the message in GenerateReport.
+                Dim fstr As String = DisplayTable_Categories(rcount)(fieldNames(count)).ToString()
                 Dim regprn As New Paragraph(New Run(fstr))
                 regprn.FontSize = 16
                 regprn.Padding = New Thickness(0)
                 Dim tcell As New TableCell(regprn)
                 tcell.Padding = New Thickness(0)
-                ' dck has 7 keys, so this centres only indices 5 and 6, the two question-count
-                ' columns.
-                If count > dck.Length - 3 Then
+                ' fieldNames has 7 entries, so this centres only indices 5 and 6, the two
+                ' question-count columns.
+                If count > fieldNames.Length - 3 Then
                     tcell.TextAlignment = TextAlignment.Center
                 End If
                 trow.Cells.Add(tcell)
@@ -154,15 +154,15 @@ Public Class ClientReport
     Private Sub DefineBody()
 
         Dim reportHeader As String = "  "
-        Dim htmlheadpara As New Paragraph(New Run(reportHeader))
-        htmlheadpara.Padding = New Thickness(4)
-        htmlheadpara.Margin = New Thickness(2)
-        htmlheadpara.Foreground = New SolidColorBrush(Colors.Black)
-        htmlheadpara.FontFamily = New FontFamily("Tahoma")
-        htmlheadpara.TextAlignment = TextAlignment.Left
-        htmlheadpara.FontSize = 14
-        fdoc.Blocks.Add(htmlheadpara)
-        fdoc.Blocks.Add((getpdftable_clientsreport(fdoc.PageWidth)))
+        Dim headerpara As New Paragraph(New Run(reportHeader))
+        headerpara.Padding = New Thickness(4)
+        headerpara.Margin = New Thickness(2)
+        headerpara.Foreground = New SolidColorBrush(Colors.Black)
+        headerpara.FontFamily = New FontFamily("Tahoma")
+        headerpara.TextAlignment = TextAlignment.Left
+        headerpara.FontSize = 14
+        fdoc.Blocks.Add(headerpara)
+        fdoc.Blocks.Add(getpdftable_clientsreport(fdoc.PageWidth))
 
     End Sub
 
@@ -193,16 +193,16 @@ Public Class ClientReport
 
             ' The .xps and .pdf names share the base name from fname.
             Dim xpsFilePath As String = IO.Path.Combine(AstrologerReportsFolder(""), IO.Path.GetFileNameWithoutExtension(fname) & ".xps")
-            Dim htmlFile As String = ""
+            Dim footerText As String = ""
 
-            ReportsUtil.SaveReport(xpsFilePath, fdoc, PrintLayout.A4.Size, userInfoObj, htmlFile)
+            ReportsUtil.SaveReport(xpsFilePath, fdoc, PrintLayout.A4.Size, userInfoObj, footerText)
 
             Return reportPath
 
         Catch ex As Exception
             ' Any failure, including folder creation, shows this message, and the empty string
             ' tells the caller no path was produced.
-            MsgBox("Error Generating Category Report" & vbCrLf & ex.Message,  , )
+            MsgBox("Error Generating Category Report" & vbCrLf & ex.Message)
             Return String.Empty
         End Try
     End Function
