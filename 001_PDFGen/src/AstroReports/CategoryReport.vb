@@ -167,16 +167,16 @@ Namespace AstroReports
             Dim tgroup As TableRowGroup = table.RowGroups(0)
             Dim row1 As TableRow
             Dim cell As TableCell
-            ' iheader and xmlpaths pair up by index. A new column needs an entry in both arrays,
-            ' plus a TableColumn and a width.
+            ' iheader and fieldNames pair up by index. A new column needs an entry in both
+            ' arrays, plus a TableColumn and a width.
             Dim iheader() As String = {"SlNo", "Categories", "Client", "Chart", "Date & Time", "Place", "Question"}
-            Dim xmlpaths() As String = {"Slno", "Categories", "Client", "Charttype", "Chartdatetime", "Place", "Question"}
+            Dim fieldNames() As String = {"Slno", "Categories", "Client", "Charttype", "Chartdatetime", "Place", "Question"}
 
 
             row1 = New TableRow()
             For inxinner = 0 To iheader.Length - 1
                 ' Create and add the header row.
-                Dim para As New Paragraph(New Run(iheader(inxinner).ToString()))
+                Dim para As New Paragraph(New Run(iheader(inxinner)))
                 para.Foreground = New SolidColorBrush(Colors.Black)
                 para.FontFamily = New FontFamily("Tahoma")
                 para.FontSize = 14
@@ -192,9 +192,9 @@ Namespace AstroReports
 
             For innerrowindex = 0 To CategoryObj.Length - 1
                 row1 = New TableRow()
-                For inx = 0 To xmlpaths.Length - 1
-                    Dim para = CategoryObj(innerrowindex)(xmlpaths(inx)).ToString()
-                    Dim cellpara = New Paragraph(New Run(para))
+                For inx = 0 To fieldNames.Length - 1
+                    Dim celltext = CategoryObj(innerrowindex)(fieldNames(inx)).ToString()
+                    Dim cellpara = New Paragraph(New Run(celltext))
                     cellpara.FontSize = 16
                     cellpara.Padding = New Thickness(0)
                     Dim cellinner As New TableCell(cellpara)
@@ -247,10 +247,10 @@ Namespace AstroReports
                 Dim pdffilePath As String = Path.Combine(AstrologerReportsFolder(""), filename)
                 Dim xpsfilePath As String = Path.Combine(AstrologerReportsFolder(""), Path.GetFileNameWithoutExtension(filename) & ".xps")
 
-                Dim heading = ""
+                Dim footerText = ""
 
                 ReportsUtil.SaveReport(xpsfilePath, fdoc,
-                                   PrintLayout.A4.Size, userInfoObj, heading)
+                                   PrintLayout.A4.Size, userInfoObj, footerText)
                 Return pdffilePath
             Catch ex As Exception
                 MsgBox("Error Generating Category Report" & vbCrLf & ex.Message)
