@@ -134,7 +134,7 @@ Public Class DBAReport
         TRow = New TableRow
         ' Starting at index 3 gives the four headings Sukshma, From, To and Period.
         For j As Integer = 3 To heading_arr.Length - 1
-            Dim txt As String = heading_arr(j).ToString
+            Dim txt As String = heading_arr(j)
             Dim para1 = New Paragraph(New Run(txt))
             para1.FontFamily = New System.Windows.Media.FontFamily("Tahoma")
             para1.FontSize = 16
@@ -216,7 +216,7 @@ Public Class DBAReport
         TRow = New TableRow
         ' Starting at index 2 gives Antara, From, To and Period, matching the data offset below.
         For j As Integer = 2 To heading_arr.Length - 1
-            Dim txt As String = heading_arr(j).ToString
+            Dim txt As String = heading_arr(j)
             Dim para1 = New Paragraph(New Run(txt))
             para1.FontFamily = New System.Windows.Media.FontFamily("Tahoma")
             para1.FontWeight = FontWeights.Bold
@@ -357,7 +357,7 @@ Public Class DBAReport
                     DasaBhuktiTR1 = New TableRow
 
                     For k As Integer = 0 To heading_dasa_arr.Length - 1
-                        Dim txt As String = heading_dasa_arr(k).ToString
+                        Dim txt As String = heading_dasa_arr(k)
                         Dim para1 = New Paragraph(New Run(txt))
                         para1.Foreground = New SolidColorBrush(System.Windows.Media.Colors.Black)
                         para1.FontFamily = New System.Windows.Media.FontFamily("Tahoma")
@@ -370,7 +370,7 @@ Public Class DBAReport
 
                     DasaBhuktiRG1.Rows.Add(DasaBhuktiTR1)
 
-                    Dim heading_arr() As String = {"dasa_bhukti_ID", "status", "Dasha", "Bhukti", "Start Date", "End Date", "Period"}
+                    Dim DasaBhuktidt_arr() As String = {"dasa_bhukti_ID", "status", "Dasha", "Bhukti", "Start Date", "End Date", "Period"}
 
                     ' Rows rowindex..cellindex are the bhuktis of the current dasa.
                     For k As Integer = rowindex To cellindex
@@ -384,8 +384,8 @@ Public Class DBAReport
                         ' Starting at index 3 reads Bhukti, Start Date, End Date and Period, in
                         ' the order of heading_dasa_arr. These column names contain spaces, unlike
                         ' the other tables.
-                        For m As Integer = 3 To heading_arr.Length - 1
-                            Dim txt_dt As String = DasaBhuktidt(k)(heading_arr(m)).ToString
+                        For m As Integer = 3 To DasaBhuktidt_arr.Length - 1
+                            Dim txt_dt As String = DasaBhuktidt(k)(DasaBhuktidt_arr(m)).ToString
                             Dim para2 As Paragraph
                             para2 = New Paragraph(New Run(txt_dt))
                             para2.FontFamily = New System.Windows.Media.FontFamily("Tahoma")
