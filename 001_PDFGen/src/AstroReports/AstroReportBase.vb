@@ -414,7 +414,7 @@ Namespace AstroReports
 
             Dim tblcl1, tblcl2 As System.Windows.Documents.TableCell
             For z1 As Integer = 0 To subtitle_dttable.Length - 1
-                Dim tblpara2 As New System.Windows.Documents.Paragraph(New System.Windows.Documents.Run(subtitle_dttable(z1).ToString))
+                Dim tblpara2 As New System.Windows.Documents.Paragraph(New System.Windows.Documents.Run(subtitle_dttable(z1)))
                 tblpara2.Foreground = New SolidColorBrush(Media.Colors.Black)
                 tblpara2.FontFamily = New System.Windows.Media.FontFamily("Tahoma")
                 tblpara2.FontSize = 14
@@ -511,7 +511,7 @@ Namespace AstroReports
             tblrw = New System.Windows.Documents.TableRow
             Dim tblcl2 As System.Windows.Documents.TableCell
             For z1 As Integer = 0 To subtitle_dttable.Length - 1
-                Dim tblpara2 As New System.Windows.Documents.Paragraph(New System.Windows.Documents.Run(subtitle_dttable(z1).ToString))
+                Dim tblpara2 As New System.Windows.Documents.Paragraph(New System.Windows.Documents.Run(subtitle_dttable(z1)))
                 tblpara2.Foreground = New SolidColorBrush(Media.Colors.Black)
                 tblpara2.FontFamily = New System.Windows.Media.FontFamily("Tahoma")
                 tblpara2.FontSize = 14
@@ -782,7 +782,7 @@ Namespace AstroReports
                 ' The bound comes from coldtls but the loop indexes subtitle_dttable. Both hold 11
                 ' entries and must stay equal.
                 For z1 As Integer = 0 To coldtls.Length - 1
-                    Dim tblpara2 As New System.Windows.Documents.Paragraph(New System.Windows.Documents.Run(subtitle_dttable(z1).ToString))
+                    Dim tblpara2 As New System.Windows.Documents.Paragraph(New System.Windows.Documents.Run(subtitle_dttable(z1)))
                     tblpara2.Foreground = New SolidColorBrush(Media.Colors.Black)
                     tblpara2.FontFamily = New System.Windows.Media.FontFamily("Tahoma")
                     tblpara2.FontSize = 14
@@ -919,9 +919,9 @@ Namespace AstroReports
         Public ReadOnly Property ClientReportsFolder As String
             Get
                 Dim reportsBase = EnsureAstroReportsFolder()
-                Dim clientfoldername As String = userInfoObj(0)("ClientID")
+                Dim ClientID As String = userInfoObj(0)("ClientID")
                 Dim ClientName As String = userInfoObj(0)("ClientName")
-                Dim clientreportsbase As String = System.IO.Path.Combine(reportsBase, ClientName + "-" + clientfoldername)
+                Dim clientreportsbase As String = System.IO.Path.Combine(reportsBase, ClientName + "-" + ClientID)
                 If Not System.IO.Directory.Exists(clientreportsbase) Then
                     System.IO.Directory.CreateDirectory(clientreportsbase)
                 End If

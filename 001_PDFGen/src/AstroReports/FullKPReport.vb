@@ -159,9 +159,9 @@ Public Class FullKPReport
         If userInfoObj(0)("ChartMethod").ToString() = "1" Or userInfoObj(0)("ChartMethod").ToString() = "0" Then
 
 
-            Dim myobjdba_Aspect As DBAReport = New DBAReport(userInfoObj, _DasaBhukti_dt, antara_dt, sukshma_dt)
+            Dim DBAReportObj As DBAReport = New DBAReport(userInfoObj, _DasaBhukti_dt, antara_dt, sukshma_dt)
 
-            mybl = myobjdba_Aspect.getpdftableDBAreport(1000)
+            mybl = DBAReportObj.getpdftableDBAreport(1000)
             objSec = New Section
             objSec.BreakPageBefore = True
             objSec.Blocks.Add(mybl)

@@ -67,7 +67,7 @@ Public Class FullVedicReport
         'row for personality title & report dt
         Dim myTr As New TableRow
 
-        Dim myparagraph As New Paragraph(New Run($"Personality Report"))
+        Dim myparagraph As New Paragraph(New Run("Personality Report"))
         myparagraph.Padding = New Thickness(2, 4, 2, 4)
 
         Dim myTc As New TableCell(myparagraph)
@@ -448,9 +448,9 @@ Public Class FullVedicReport
         myTR = New TableRow
         ' These labels are also the field names read from each saptaka row, so renaming a header
         ' changes the lookup key.
-        Dim myParl = New String() {"Planet", "Rasi", "Drekkana", "Saptam", "Navam", "Dasham", "Dwadash", "Shodasha"}
-        For i = 0 To myParl.Count - 1
-            Dim myitm As Paragraph = New Paragraph(New Run(myParl(i).ToString))
+        Dim fieldNames = New String() {"Planet", "Rasi", "Drekkana", "Saptam", "Navam", "Dasham", "Dwadash", "Shodasha"}
+        For i = 0 To fieldNames.Count - 1
+            Dim myitm As Paragraph = New Paragraph(New Run(fieldNames(i)))
             myitm.Foreground = New SolidColorBrush(Colors.Black)
             myitm.FontFamily = New FontFamily("Tahoma")
             myitm.FontSize = 14
@@ -463,9 +463,9 @@ Public Class FullVedicReport
         ' An empty saptaka source leaves only the title and header rows.
         For posnumdt = 0 To SaptakaObj.length - 1
             myTR = New TableRow
-            For j = 0 To myParl.Length - 1
+            For j = 0 To fieldNames.Length - 1
                 ' A row missing one of the label fields fails at this lookup.
-                Dim myValue As String = SaptakaObj(posnumdt)(myParl(j)).ToString
+                Dim myValue As String = SaptakaObj(posnumdt)(fieldNames(j)).ToString
                 Dim myitm As Paragraph = New Paragraph(New Run(myValue))
                 myitm.Padding = New Thickness(2, 2, 2, 0)
                 Dim mycell As TableCell = New TableCell(myitm)
@@ -500,12 +500,12 @@ Public Class FullVedicReport
         myTR = New TableRow
         ' Row values are read with these keys, while the header shows "Name" and then the numbers
         ' 1 to 12 in place of c1 to c12.
-        Dim myParl = New String() {"Name", "c1", "c2", "c3", "c4", "c5", "c6", "c7", "c8", "c9", "c10", "c11", "c12"}
-        For i = 0 To myParl.Length - 1
+        Dim fieldNames = New String() {"Name", "c1", "c2", "c3", "c4", "c5", "c6", "c7", "c8", "c9", "c10", "c11", "c12"}
+        For i = 0 To fieldNames.Length - 1
             mytbl.Columns.Add(New TableColumn)
             ' Only the first column gets a fixed width, 959 * 13 / 100, about 124.7.
-            mytbl.Columns(0).Width = New GridLength((ContentTotlwidth * myParl.Length) / 100)
-            Dim stitmvalue As String = IIf(i = 0, myParl(i).ToString, i.ToString)
+            mytbl.Columns(0).Width = New GridLength((ContentTotlwidth * fieldNames.Length) / 100)
+            Dim stitmvalue As String = IIf(i = 0, fieldNames(i), i.ToString)
             Dim myitm As Paragraph = New Paragraph(New Run(stitmvalue))
             myitm.Foreground = New SolidColorBrush(Colors.Black)
             myitm.FontFamily = New FontFamily("Tahoma")
@@ -520,9 +520,9 @@ Public Class FullVedicReport
         ' An empty ashtakavarga source leaves only the title and header rows.
         For posnumdt = 0 To sourcedt.length - 1
             myTR = New TableRow
-            For j = 0 To myParl.Length - 1
+            For j = 0 To fieldNames.Length - 1
 
-                Dim myValue As String = sourcedt(posnumdt)(myParl(j)).ToString
+                Dim myValue As String = sourcedt(posnumdt)(fieldNames(j)).ToString
 
                 Dim myitm As Paragraph = New Paragraph(New Run(myValue))
                 myitm.FontSize = 16
@@ -540,7 +540,7 @@ Public Class FullVedicReport
     Protected Overrides Sub DefineBody()
         ' This title paragraph goes in before the report table, so it sits above the first page's
         ' border.
-        Dim paragraph As New Paragraph(New Run($"   Full Vedic Report  "))
+        Dim paragraph As New Paragraph(New Run("   Full Vedic Report  "))
         paragraph.Padding = New Thickness(2)
         paragraph.Margin = New Thickness(2)
         paragraph.Foreground = New SolidColorBrush(Colors.Black)
