@@ -203,7 +203,6 @@ Namespace AstroReports
 
 
             ctvHeaderFooter.Children.Add(border)
-            Dim drawingHeaderFooter = originalPage.Visual
             ctvHeaderFooter.Children.Add(originalPage.Visual)
 
             '----------------------Set Footeres-----------------
@@ -271,12 +270,12 @@ Namespace AstroReports
                                   New Size(_pageSize.Width, footerMargin)))
 
 
-            FooterTextright.Arrange((New Rect(
+            FooterTextright.Arrange(New Rect(
                                   New Point(0, _pageSize.Height - footerMargin + 30),
-                                  New Size(_pageSize.Width, footerMargin + 10))))
-            FooterTextRight1.Arrange((New Rect(
+                                  New Size(_pageSize.Width, footerMargin + 10)))
+            FooterTextRight1.Arrange(New Rect(
                                   New Point(0, _pageSize.Height - footerMargin + 10),
-                                  New Size(_pageSize.Width - 110, footerMargin))))
+                                  New Size(_pageSize.Width - 110, footerMargin)))
 
 
             ctvHeaderFooter.Children.Add(gridfooter)
@@ -303,11 +302,11 @@ Namespace AstroReports
         ''' </summary>
         Public Function GetTortaDexLogo() As System.Drawing.Image
 
-            Dim AstrlogerPhotoPath As String = _Clientdetails(0)("AstroFolder")
+            Dim astroFolder As String = _Clientdetails(0)("AstroFolder")
 
-            Dim imgLogoTemp As String = "tortadex-logo"
+            Dim logoName As String = "tortadex-logo"
 
-            For Each imagFile As String In Directory.GetFiles(AstrlogerPhotoPath, imgLogoTemp & ".*")
+            For Each imagFile As String In Directory.GetFiles(astroFolder, logoName & ".*")
                 Return System.Drawing.Image.FromFile(imagFile)
 
             Next imagFile
