@@ -37,11 +37,8 @@ Public Class PredictionReport
         Dim tablerow = New TableRow
 
 
-        Dim bdrme As Block
-        bdrme = table
-
         Dim s As New Section
-        s.Blocks.Add(bdrme)
+        s.Blocks.Add(table)
         fdoc.Blocks.Add(s)
 
         Dim wtableForPrediction As Table = getpdftable_UserPrediction("prediction", PredictionObj)
