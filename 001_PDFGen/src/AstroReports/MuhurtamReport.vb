@@ -174,8 +174,8 @@ Public Class MuhurtamReport
         cell.Padding = New Thickness(0)
         tblrow.Cells.Add(cell)
 
-        Dim nakbhumi As String = userInfoObj(0)("nak_NameFullmoon")
-        parag = New Paragraph(New Run(": " + nakbhumi))
+        Dim nakstr As String = userInfoObj(0)("nak_NameFullmoon")
+        parag = New Paragraph(New Run(": " + nakstr))
         parag.FontSize = 16
         parag.Padding = New Thickness(0)
         cell = New TableCell(parag)

@@ -109,7 +109,7 @@ Public Class OnePageReport
 
         ''''' Adding the new Row with the Image
         Dim Secondrow As TableRow
-        Dim iss As New System.Windows.Controls.Image()  ''' this way i can set the center and dimension of the image
+        Dim chartImage As New System.Windows.Controls.Image()  ''' this way i can set the center and dimension of the image
         Dim src As New System.Windows.Media.Imaging.BitmapImage()
         src.BeginInit()
         ' BitmapImage reads from the current position, so the stream is rewound in case earlier
@@ -118,15 +118,15 @@ Public Class OnePageReport
         img64.Seek(0, SeekOrigin.Begin) ' move to the begingin of the stream
         src.StreamSource = img64
         src.EndInit()
-        iss.Source = src
-        iss.Width = 550
-        iss.Height = 420
+        chartImage.Source = src
+        chartImage.Width = 550
+        chartImage.Height = 420
         ' Fill forces the image to 550x420, so a source with another aspect ratio is distorted.
-        iss.Stretch = Stretch.Fill
-        iss.Margin = New Thickness(0, 5, 5, 0)
-        Dim bb1 As New BlockUIContainer()
-        bb1.Child = iss
-        Dim Imgcell As New TableCell(bb1)
+        chartImage.Stretch = Stretch.Fill
+        chartImage.Margin = New Thickness(0, 5, 5, 0)
+        Dim chartBlock As New BlockUIContainer()
+        chartBlock.Child = chartImage
+        Dim Imgcell As New TableCell(chartBlock)
         Imgcell.BorderBrush = New SolidColorBrush(Colors.Black)
         Imgcell.Padding = New Thickness(0, 0, 0, 0)
         Secondrow = New TableRow()
@@ -136,9 +136,9 @@ Public Class OnePageReport
         Dim tblUserinfo As Table = getpdftable_Userinfo(pgwidth - 700)
         tblUserinfo.BorderThickness = New Thickness(0)
         tblUserinfo.BorderBrush = New SolidColorBrush(Colors.Black)
-        Dim RowinfoImar As New TableCell(tblUserinfo)  '' this contains userinf, only
-        RowinfoImar.Padding = New Thickness(2)
-        Secondrow.Cells.Add(RowinfoImar)
+        Dim userInfoCell As New TableCell(tblUserinfo)  '' this contains userinf, only
+        userInfoCell.Padding = New Thickness(2)
+        Secondrow.Cells.Add(userInfoCell)
         tblRowGroup.Rows.Add(Secondrow)
 
         '''''''''''''''''''''''Creating we table for House and Antara dasa
