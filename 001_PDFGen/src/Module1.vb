@@ -56,7 +56,7 @@ Public Module Module1
             End If
 
         Catch ex As Exception
-            Console.Write(ex.StackTrace.ToString())
+            Console.Write(ex.StackTrace)
             ' Waits for Enter so the trace stays readable before the console closes.
             Console.ReadLine()
         Finally
